@@ -187,7 +187,7 @@ Public Class ScreenCapture
         Next
 
         'define a 32-bit ARGB (8 bits per channel) image of the screen's dimensions in pixels
-        bmpCapture = New Bitmap((screen.Bounds).Width, (screen.Bounds).Height)
+        bmpCapture = New Bitmap(rectScreen.Width, rectScreen.Height)
 
         'create a Graphics object to operate on the Image
         g = Graphics.FromImage(bmpCapture)
