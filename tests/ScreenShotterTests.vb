@@ -1,4 +1,5 @@
 Imports System.IO
+Imports System.Runtime.InteropServices
 Imports System.Threading
 Imports System.Windows.Forms
 Imports Xunit
@@ -14,8 +15,8 @@ Public Class ScreenShotterTests
     Private Shared ReadOnly FormColor As Color = Color.FromArgb(200, 30, 60)
     Private ReadOnly dir As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
     Private form As Form
-    ' The form's client area in screen coordinates.
-    Private client As Rectangle
+    ' The form's client area in screen coordinates, and the form's outer rectangle.
+    Private client, bounds As Rectangle
 
     Public Sub New()
         Dim shown As New ManualResetEvent(False)
@@ -23,6 +24,7 @@ Public Class ScreenShotterTests
                                  form = New Form With {.StartPosition = FormStartPosition.Manual, .Location = New Point(100, 120), .ClientSize = New Size(300, 200), .BackColor = FormColor}
                                  AddHandler form.Shown, Sub()
                                                             client = form.RectangleToScreen(form.ClientRectangle)
+                                                            bounds = form.Bounds
                                                             shown.Set()
                                                         End Sub
                                  Application.Run(form)
@@ -80,5 +82,55 @@ Public Class ScreenShotterTests
             Assert.Equal(New Size(100, 50), img.Size)
             AssertFormColour(img, New Rectangle(0, 0, 100, 50), 12)
         End Using
+    End Sub
+
+    ''' <summary>
+    ''' Captures the form by its handle, then checks that the image is the window's size and shows
+    ''' the form's client area where it lies in the window.
+    ''' </summary>
+    Private Sub AssertWindowCapture()
+        Dim file As String = Path.Combine(dir, "window.bmp")
+        Dim output As String() = Run("-W", "-BMP", form.Handle.ToString(), file)
+        Assert.Equal("1", output.Last())
+        Using img As New Bitmap(file)
+            Assert.Equal(bounds.Size, img.Size)
+            AssertFormColour(img, New Rectangle(client.X - bounds.X, client.Y - bounds.Y, client.Width, client.Height), 0)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub WindowByHandle()
+        AssertWindowCapture()
+    End Sub
+
+    <DllImport("libX11")>
+    Private Shared Function XOpenDisplay(name As IntPtr) As IntPtr
+    End Function
+
+    <DllImport("libX11")>
+    Private Shared Function XUnmapWindow(display As IntPtr, window As IntPtr) As Integer
+    End Function
+
+    <DllImport("libX11")>
+    Private Shared Function XCloseDisplay(display As IntPtr) As Integer
+    End Function
+
+    <Fact>
+    Public Sub UnmappedWindowIsRestored()
+        ' Unmapped through X, as Form.Hide would also make Mono stop painting the form.
+        Dim display As IntPtr = XOpenDisplay(IntPtr.Zero)
+        XUnmapWindow(display, form.Handle)
+        XCloseDisplay(display)
+        AssertWindowCapture()
+    End Sub
+
+    <Fact>
+    Public Sub JpegOfNoWindowPrintsTheErrorAndWritesNothing()
+        Dim file As String = Path.Combine(dir, "none.jpg")
+        Dim output As String() = Run("-W", "-JPG", "12345", "80", file)
+        Assert.Equal(2, output.Length)
+        Assert.NotEmpty(output(0))
+        Assert.Equal("1", output(1))
+        Assert.False(System.IO.File.Exists(file))
     End Sub
 End Class
