@@ -63,6 +63,7 @@ Public Class ScreenCapture
         Else
             bmpScreenshot.Save(strFileName, format)
         End If
+        bmpScreenshot.Dispose()
 
     End Sub
     Public Sub CaptureDesktopToFile(ByVal strFileName As String, ByVal strImgFormat As String, Optional ByVal iQuality As Integer = 75)
@@ -100,6 +101,7 @@ Public Class ScreenCapture
         Else
             bmpScreenshot.Save(strFileName, format)
         End If
+        bmpScreenshot.Dispose()
 
     End Sub
     Public Sub CaptureRectangleToFile(ByVal strFileName As String, ByVal strImgFormat As String, ByVal strDimensions As String, Optional ByVal iQuality As Integer = 75)
@@ -144,6 +146,7 @@ Public Class ScreenCapture
         Else
             bmpScreenshot.Save(strFileName, format)
         End If
+        bmpScreenshot.Dispose()
     End Sub
 
     ''' <summary>
@@ -166,6 +169,8 @@ Public Class ScreenCapture
         Dim rectDestination As New Rectangle(0, 0, rectCapture.Width, rectCapture.Height)
         ' Copies the source area pixel for pixel to the new bitmap's origin.
         g2.DrawImage(bmpScreenshot, rectDestination, rectCapture.X, rectCapture.Y, rectCapture.Width, rectCapture.Height, GraphicsUnit.Pixel)
+        g2.Dispose()
+        bmpScreenshot.Dispose()
 
         Return bmpCapture
     End Function

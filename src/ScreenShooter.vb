@@ -7,6 +7,17 @@ Module ScreenShooter
         ' are "-S fmt [quality] file", "-W fmt handle [quality] file" and "-R fmt [quality]
         ' x,y,w,h file". The quality value appears only with -JPG.
         Dim args As String() = System.Environment.GetCommandLineArgs()
+        ' With the program path, -S needs 4 elements and -W and -R 5; -JPG adds the quality. An
+        ' unrecognized switch needs nothing more.
+        Dim needed As Integer = 2
+        If args.Length > 1 AndAlso args(1).ToUpper = "-S" Then needed = 4
+        If args.Length > 1 AndAlso (args(1).ToUpper = "-W" OrElse args(1).ToUpper = "-R") Then needed = 5
+        If needed > 2 AndAlso args.Length > 2 AndAlso args(2).ToUpper = "-JPG" Then needed += 1
+        If args.Length < needed Then
+            Console.WriteLine("Usage: ScreenShotter -S fmt [quality] file | -W fmt handle [quality] file | -R fmt [quality] x,y,w,h file")
+            Environment.ExitCode = 1
+            Return
+        End If
         Select Case args(1).ToUpper
             Case "-S"
                 Select Case args(2).ToUpper
@@ -26,12 +37,14 @@ Module ScreenShooter
                 Select Case args(2).ToUpper
                     Case "-JPG"
                         ' This is the only path that catches errors. It prints the message and
-                        ' still reaches the final output line.
+                        ' ends without the final output line.
                         Try
                             sc.CaptureWindowToFile _
                         (args(5), param1, args(2), args(4))
                         Catch e As Exception
                             Console.WriteLine(e.Message)
+                            Environment.ExitCode = 1
+                            Return
                         End Try
                         Exit Select
                     Case Else
@@ -53,7 +66,7 @@ Module ScreenShooter
                 Exit Select
         End Select
 
-        ' This is printed after every path that returns normally, including an unrecognized first
+        ' This is printed after every capture that returns normally, and after an unrecognized first
         ' switch.
         Console.WriteLine("1")
     End Sub

@@ -214,8 +214,7 @@ Public Class User32
     End Function
 
     <DllImport("user32")> _
-    Public Shared Function FlashWindow(ByVal hwnd As Integer, _
-            ByVal pwfi As FLASHWINFO) As Integer
+    Public Shared Function FlashWindowEx(ByRef pwfi As FLASHWINFO) As Integer
     End Function
 
     ''' <summary>

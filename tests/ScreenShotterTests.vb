@@ -128,9 +128,17 @@ Public Class ScreenShotterTests
     Public Sub JpegOfNoWindowPrintsTheErrorAndWritesNothing()
         Dim file As String = Path.Combine(dir, "none.jpg")
         Dim output As String() = Run("-W", "-JPG", "12345", "80", file)
-        Assert.Equal(2, output.Length)
-        Assert.NotEmpty(output(0))
-        Assert.Equal("1", output(1))
+        Assert.Single(output)
+        Assert.NotEqual("1", output(0))
         Assert.False(System.IO.File.Exists(file))
+    End Sub
+
+    <Fact>
+    Public Sub TooFewArgumentsPrintTheUsage()
+        For Each args As String() In New String()() {New String() {}, New String() {"-R", "-JPG", "80", "0,0,10,10"}}
+            Dim output As String() = Run(args)
+            Assert.Single(output)
+            Assert.StartsWith("Usage:", output(0))
+        Next
     End Sub
 End Class
