@@ -1,5 +1,3 @@
-Imports System.Threading
-Imports System.Runtime.InteropServices
 Imports System.ComponentModel
 Imports System.Drawing.Imaging
 
@@ -13,7 +11,6 @@ Public Class ScreenCapture
         'Create a new bitmap.
         Dim bmpScreenshot As Bitmap
 
-        Dim Flags1 As Integer
         Dim encParams As New Imaging.EncoderParameters(1)
         Dim format As ImageFormat
         Dim encInfo As ImageCodecInfo
@@ -40,15 +37,13 @@ Public Class ScreenCapture
                 format = ImageFormat.Tiff
         End Select
 
-        Flags1 = User32.IsIconic(hWnd)
         ' A minimized window has nothing on screen to copy, so it is restored first.
-        If Flags1 = 1 Then
-
-            Dim fcontrolRet As Integer = User32.SendMessage(hWnd, User32.WM_SYSCOMMAND, User32.SC_RESTORE, 0)
+        If User32.IsIconic(hWnd) = 1 Then
+            User32.SendMessage(hWnd, User32.WM_SYSCOMMAND, User32.SC_RESTORE, 0)
         End If
         ' The pixels are read from the screen area the window covers. Bringing the window to the
         ' front keeps other windows out of the image.
-        Dim setforeground As Integer = User32.SetForegroundWindow(hWnd)
+        User32.SetForegroundWindow(hWnd)
         bmpScreenshot = CaptureWindow(hWnd)
         ' GetDirectoryName gives an empty string for a bare file name. In that case the file is
         ' saved to the current directory and no folder is created.
@@ -111,7 +106,7 @@ Public Class ScreenCapture
         Dim encInfo As ImageCodecInfo
         Dim rectCapture As Rectangle
 
-        Dim rect1() As String
+        Dim rectParts() As String
 
         Select Case strImgFormat.ToUpper
             Case "-JPG"
@@ -133,8 +128,8 @@ Public Class ScreenCapture
         ' Expects "x,y,width,height". For example, "10,20,300,200" is a 300 by 200 area whose
         ' top-left corner is at 10,20. Fewer than four parts throws, and each part is converted to
         ' Integer.
-        rect1 = strDimensions.Split(",")
-        rectCapture = New Rectangle(rect1(0), rect1(1), rect1(2), rect1(3))
+        rectParts = strDimensions.Split(",")
+        rectCapture = New Rectangle(rectParts(0), rectParts(1), rectParts(2), rectParts(3))
         bmpScreenshot = CaptureRectangle(rectCapture)
         Dim dirname As String = System.IO.Path.GetDirectoryName(strFileName)
         If dirname <> "" AndAlso System.IO.Directory.Exists(dirname) = False Then
@@ -162,14 +157,13 @@ Public Class ScreenCapture
         Dim bmpScreenshot As Bitmap = Me.CaptureDesktop
         bmpCapture = New Bitmap(rectCapture.Width, rectCapture.Height, bmpScreenshot.PixelFormat)
         'copy just the region of the captured screen specified
-        Dim g2 As Graphics
-        ' FromImage is Shared, so calling it through the unassigned variable still works.
-        g2 = g2.FromImage(bmpCapture)
+        Dim g As Graphics
+        g = Graphics.FromImage(bmpCapture)
 
         Dim rectDestination As New Rectangle(0, 0, rectCapture.Width, rectCapture.Height)
         ' Copies the source area pixel for pixel to the new bitmap's origin.
-        g2.DrawImage(bmpScreenshot, rectDestination, rectCapture.X, rectCapture.Y, rectCapture.Width, rectCapture.Height, GraphicsUnit.Pixel)
-        g2.Dispose()
+        g.DrawImage(bmpScreenshot, rectDestination, rectCapture.X, rectCapture.Y, rectCapture.Width, rectCapture.Height, GraphicsUnit.Pixel)
+        g.Dispose()
         bmpScreenshot.Dispose()
 
         Return bmpCapture
@@ -201,7 +195,7 @@ Public Class ScreenCapture
         g.CompositingQuality = System.Drawing.Drawing2D.CompositingQuality.HighSpeed
 
         'If the extents are negative, we will need make the window as big as both monitors combined (in screen space).
-        g.FillRectangle(SystemBrushes.Desktop, 0, 0, CInt(rectScreen.Width - rectScreen.X), CInt(rectScreen.Height - rectScreen.Y))
+        g.FillRectangle(SystemBrushes.Desktop, 0, 0, rectScreen.Width - rectScreen.X, rectScreen.Height - rectScreen.Y)
 
         'get the GDI device context for this Graphics context
         Dim hdcDestination As IntPtr = g.GetHdc
@@ -271,7 +265,7 @@ Public Class ScreenCapture
 
         'create a Graphics object to operate on the Image
         Dim g As Graphics
-        g = g.FromImage(bmpCapture)
+        g = Graphics.FromImage(bmpCapture)
 
         'get the GDI device context for this Graphics context
         Dim hdcDestination As IntPtr = g.GetHdc
