@@ -24,46 +24,40 @@ Module ScreenShooter
                     Case "-JPG"
                         sc.CaptureDesktopToFile _
                             (args(4), args(2), args(3))
-                        Exit Select
                     Case Else
                         sc.CaptureDesktopToFile _
                             (args(3), args(2))
                 End Select
-                Exit Select
             Case "-W"
                 ' The string is converted implicitly, so a non-numeric handle throws here for
                 ' every format.
-                Dim param1 As Integer = args(3)
+                Dim hWnd As Integer = args(3)
                 Select Case args(2).ToUpper
                     Case "-JPG"
                         ' This is the only path that catches errors. It prints the message and
                         ' ends without the final output line.
                         Try
                             sc.CaptureWindowToFile _
-                        (args(5), param1, args(2), args(4))
+                        (args(5), hWnd, args(2), args(4))
                         Catch e As Exception
                             Console.WriteLine(e.Message)
                             Environment.ExitCode = 1
                             Return
                         End Try
-                        Exit Select
                     Case Else
                         sc.CaptureWindowToFile _
-                      (args(4), param1, args(2))
+                      (args(4), hWnd, args(2))
 
                 End Select
-                Exit Select
             Case "-R"
                 Select Case args(2).ToUpper
                     Case "-JPG"
                         sc.CaptureRectangleToFile _
                             (args(5), args(2), args(4), args(3))
-                        Exit Select
                     Case Else
                         sc.CaptureRectangleToFile _
                             (args(4), args(2), args(3))
                 End Select
-                Exit Select
         End Select
 
         ' This is printed after every capture that returns normally, and after an unrecognized first
